@@ -1,0 +1,55 @@
+Imports RPN
+Imports Xunit
+
+Public Class RPNAccessorTests
+    Private ReadOnly rpn As New RPNAccessor
+
+    Private Function Solve(equation As String) As Double
+        Dim variables As Dictionary(Of String, Double) = Nothing
+        rpn.solveRPN(equation, variables)
+        Return variables("ans")
+    End Function
+
+    <Fact>
+    Sub SolvesTextIntoAns()
+        Assert.Equal(5.0, Solve("1 2 3 + *"))
+        Assert.Equal(1.0, Solve("90 sin"), 12)
+        Assert.Equal(Math.PI, Solve("pi"))
+        Assert.Equal(0.0, Solve(""))
+    End Sub
+
+    <Fact>
+    Sub KeepsVariablesAcrossSolves()
+        Dim variables As New Dictionary(Of String, Double)
+        rpn.solveRPN("5 $$X set", variables)
+        rpn.solveRPN("$x 2 *", variables)
+        Assert.Equal(10.0, variables("ans"))
+        rpn.solveRPN("$ans 1 +", variables)
+        Assert.Equal(11.0, variables("ans"))
+    End Sub
+
+    <Fact>
+    Sub CompilesToTokenRecords()
+        Assert.Equal(New Byte() {7, 3, 1, 1, 43, 1, 48, 0}, rpn.compileRPN("+"))
+    End Sub
+
+    <Theory>
+    <InlineData("1 2 + ")>
+    <InlineData("-1.5 abs ceil e * 90 cos + $$v set $v")>
+    Sub SolvesBytesAsText(equation As String)
+        Dim variables As Dictionary(Of String, Double) = Nothing
+        rpn.solveRPN(rpn.compileRPN(equation), variables)
+        Assert.Equal(Solve(equation), variables("ans"))
+    End Sub
+
+    <Theory>
+    <InlineData("1 +", "Stack underflow.")>
+    <InlineData("2 foo", "Invalid function name")>
+    <InlineData("$y", "not defined yet")>
+    <InlineData("2 #", "Invalid character")>
+    <InlineData("1 2", "doesn't simplify")>
+    <InlineData("5 3 set", "not a variable and a number")>
+    Sub RefusesBadInput(equation As String, reason As String)
+        Assert.Contains(reason, Assert.ThrowsAny(Of Exception)(Sub() Solve(equation)).Message)
+    End Sub
+End Class
