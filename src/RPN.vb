@@ -230,11 +230,11 @@ Module RPN
                         Throw New Exception("Tokens on stack for operation are not numbers.")
                     End If
 
-                    ' num1 is the value pushed last, so the top of the stack is the left operand.
-                    ' For example, "5 3 -" gives 3 - 5 = -2, "2 3 ^" gives 3 ^ 2 = 9, and "6 3 /"
-                    ' gives 3 / 6 = 0.5.
-                    dblLoop = num1.dblData
-                    dblResult = num2.dblData
+                    ' num2 was pushed first, so it is the left operand and num1 the right one.
+                    ' For example, "5 3 -" gives 5 - 3 = 2, "2 3 ^" gives 2 ^ 3 = 8, and "6 3 /"
+                    ' gives 6 / 3 = 2.
+                    dblLoop = num2.dblData
+                    dblResult = num1.dblData
 
                     'Run the operation.
                     Select Case Token.Oper
@@ -245,7 +245,7 @@ Module RPN
                         Case enOperator.OPER_MULTIPLY
                             dblResult = dblLoop * dblResult
                         Case enOperator.OPER_DIVIDE
-                            ' The divisor is num2, the lower value. It is checked explicitly so
+                            ' The divisor is num1, the top value. It is checked explicitly so
                             ' that a zero divisor throws instead of producing an infinity or NaN.
                             If dblResult = 0 Then Throw New Exception("Divide by zero.")
                             dblResult = dblLoop / dblResult

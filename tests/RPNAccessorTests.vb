@@ -43,6 +43,18 @@ Public Class RPNAccessorTests
     End Sub
 
     <Theory>
+    <InlineData("5 3 -", 2.0)>
+    <InlineData("6 3 /", 2.0)>
+    <InlineData("2 3 ^", 8.0)>
+    Sub TakesTheLowerValueAsLeftOperand(equation As String, expected As Double)
+        Dim variables As Dictionary(Of String, Double) = Nothing
+        rpn.solveRPN(rpn.compileRPN(equation), variables)
+        Assert.Equal(expected, variables("ans"))
+        Assert.Equal(expected, Solve(equation))
+    End Sub
+
+    <Theory>
+    <InlineData("5 0 /", "Divide by zero.")>
     <InlineData("1 +", "Stack underflow.")>
     <InlineData("2 foo", "Invalid function name")>
     <InlineData("$y", "not defined yet")>
