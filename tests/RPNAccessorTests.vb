@@ -10,6 +10,12 @@ Public Class RPNAccessorTests
         Return variables("ans")
     End Function
 
+    Private Function SolveCompiled(equation As String) As Double
+        Dim variables As Dictionary(Of String, Double) = Nothing
+        rpn.solveRPN(rpn.compileRPN(equation), variables)
+        Return variables("ans")
+    End Function
+
     <Fact>
     Sub SolvesTextIntoAns()
         Assert.Equal(5.0, Solve("1 2 3 + *"))
@@ -37,9 +43,7 @@ Public Class RPNAccessorTests
     <InlineData("1 2 + ")>
     <InlineData("-1.5 abs ceil e * 90 cos + $$v set $v")>
     Sub SolvesBytesAsText(equation As String)
-        Dim variables As Dictionary(Of String, Double) = Nothing
-        rpn.solveRPN(rpn.compileRPN(equation), variables)
-        Assert.Equal(Solve(equation), variables("ans"))
+        Assert.Equal(Solve(equation), SolveCompiled(equation))
     End Sub
 
     <Theory>
@@ -47,9 +51,7 @@ Public Class RPNAccessorTests
     <InlineData("6 3 /", 2.0)>
     <InlineData("2 3 ^", 8.0)>
     Sub TakesTheLowerValueAsLeftOperand(equation As String, expected As Double)
-        Dim variables As Dictionary(Of String, Double) = Nothing
-        rpn.solveRPN(rpn.compileRPN(equation), variables)
-        Assert.Equal(expected, variables("ans"))
+        Assert.Equal(expected, SolveCompiled(equation))
         Assert.Equal(expected, Solve(equation))
     End Sub
 
