@@ -1,5 +1,3 @@
-Imports RPN
-
 ' Solves each argument as text and as its compiled bytes, each form with its own variables.
 Module Program
     Sub Main(args As String())

@@ -1,6 +1,3 @@
-Imports RPN
-Imports Xunit
-
 Public Class RPNAccessorTests
     Private ReadOnly rpn As New RPNAccessor
 
