@@ -78,9 +78,9 @@ Module RPN
             bytea.Add(CByte(Data.Length))
             bytea.AddRange(Text.Encoding.ASCII.GetBytes(Data))
             ' The number is written as ToString text and read back with Double.Parse, and both use
-            ' the current culture. Writer and reader must therefore share a number format.
-            bytea.Add(CByte(dblData.ToString.Length))
-            bytea.AddRange(Text.Encoding.ASCII.GetBytes(dblData.ToString))
+            ' the invariant culture, so the bytes read the same under any culture.
+            bytea.Add(CByte(dblData.ToString(Globalization.CultureInfo.InvariantCulture).Length))
+            bytea.AddRange(Text.Encoding.ASCII.GetBytes(dblData.ToString(Globalization.CultureInfo.InvariantCulture)))
             bytea.Add(CByte(Func))
 
             Return bytea.ToArray
@@ -98,7 +98,7 @@ Module RPN
             Dim ptr As Integer = DataLen + 3
             Data = Text.Encoding.ASCII.GetString(serialized, 3, DataLen)
             DataLen = serialized(ptr)
-            dblData = Double.Parse(Text.Encoding.ASCII.GetString(serialized, ptr + 1, DataLen))
+            dblData = Double.Parse(Text.Encoding.ASCII.GetString(serialized, ptr + 1, DataLen), Globalization.CultureInfo.InvariantCulture)
             ptr += DataLen + 1
             Func = CType(serialized(ptr), enFunction)
         End Sub
@@ -483,8 +483,8 @@ Module RPN
             If Equation.Length = 0 Then Exit While
         End While
 
-        ' Double.Parse uses the current culture, so how the "." is read depends on it.
-        Return New Token(enTokenType.TOKEN_NUMBER, Double.Parse(Output))
+        ' The "." is always the decimal point, whatever the current culture.
+        Return New Token(enTokenType.TOKEN_NUMBER, Double.Parse(Output, Globalization.CultureInfo.InvariantCulture))
     End Function
 
     Private Function isOperator(ByVal Equation As String) As Boolean

@@ -43,6 +43,18 @@ Public Class RPNAccessorTests
         Assert.Equal(Solve(equation), SolveCompiled(equation))
     End Sub
 
+    <Fact>
+    Sub ReadsNumbersAlikeUnderAnyCulture()
+        Dim culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("sv-SE")
+        Try
+            Assert.Equal(-0.5, Solve("-1.5 1 +"))
+            Assert.Equal(-0.5, SolveCompiled("-1.5 1 +"))
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
+
     <Theory>
     <InlineData("5 3 -", 2.0)>
     <InlineData("6 3 /", 2.0)>
