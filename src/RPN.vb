@@ -79,8 +79,9 @@ Module RPN
             bytea.AddRange(Text.Encoding.ASCII.GetBytes(Data))
             ' The number is written as ToString text and read back with Double.Parse, and both use
             ' the invariant culture, so the bytes read the same under any culture.
-            bytea.Add(CByte(dblData.ToString(Globalization.CultureInfo.InvariantCulture).Length))
-            bytea.AddRange(Text.Encoding.ASCII.GetBytes(dblData.ToString(Globalization.CultureInfo.InvariantCulture)))
+            Dim dblText As String = dblData.ToString(Globalization.CultureInfo.InvariantCulture)
+            bytea.Add(CByte(dblText.Length))
+            bytea.AddRange(Text.Encoding.ASCII.GetBytes(dblText))
             bytea.Add(CByte(Func))
 
             Return bytea.ToArray
