@@ -195,7 +195,7 @@ Module RPN
         Dim Token, num1, num2 As Token
         Dim Stack As Stack = New Stack()
         Dim intLoop As Integer
-        Dim dblLoop, dblResult As Double
+        Dim dblLeft, dblResult As Double
 
         ' variables is ByRef, so a dictionary created here is handed back to the caller through
         ' the public overloads. That is how "ans" reaches a caller who passed nothing.
@@ -234,24 +234,24 @@ Module RPN
                     ' num2 was pushed first, so it is the left operand and num1 the right one.
                     ' For example, "5 3 -" gives 5 - 3 = 2, "2 3 ^" gives 2 ^ 3 = 8, and "6 3 /"
                     ' gives 6 / 3 = 2.
-                    dblLoop = num2.dblData
+                    dblLeft = num2.dblData
                     dblResult = num1.dblData
 
                     'Run the operation.
                     Select Case Token.Oper
                         Case enOperator.OPER_ADD
-                            dblResult = dblLoop + dblResult
+                            dblResult = dblLeft + dblResult
                         Case enOperator.OPER_SUBTRACT
-                            dblResult = dblLoop - dblResult
+                            dblResult = dblLeft - dblResult
                         Case enOperator.OPER_MULTIPLY
-                            dblResult = dblLoop * dblResult
+                            dblResult = dblLeft * dblResult
                         Case enOperator.OPER_DIVIDE
                             ' The divisor is num1, the top value. It is checked explicitly so
                             ' that a zero divisor throws instead of producing an infinity or NaN.
                             If dblResult = 0 Then Throw New Exception("Divide by zero.")
-                            dblResult = dblLoop / dblResult
+                            dblResult = dblLeft / dblResult
                         Case enOperator.OPER_EXPONENT
-                            dblResult = dblLoop ^ dblResult
+                            dblResult = dblLeft ^ dblResult
                         Case Else
                             Throw New Exception("Internal parser error:" & vbCrLf & "I managed to tokenise an operator but I'm missing the code to actually perform the operation.")
                     End Select
