@@ -93,7 +93,7 @@ Module RPN
         ''' </summary>
         Public Sub New(ByVal serialized As Byte())
             'Turn the serialized data held in a byte array into an unserialized token. 
-            [Type] = CType(serialized(0), enTokenType)
+            Type = CType(serialized(0), enTokenType)
             Oper = CType(serialized(1), enOperator)
             Dim DataLen As Integer = serialized(2)
             Dim ptr As Integer = DataLen + 3
@@ -176,11 +176,9 @@ Module RPN
     Public Sub solveRPN(ByVal Equation As String, Optional ByRef variables As Dictionary(Of String, Double) = Nothing)
         'Takes an RPN equation string, tokenises it, solves it, and then yadda yadda yadda. The result is returned in `variables("ans")`.
         Dim tokenList As List(Of Token) = New List(Of Token)
-        Dim Token As Token
 
         While Equation.Length > 0
-            Token = nextToken(Equation)
-            tokenList.Add(Token)
+            tokenList.Add(nextToken(Equation))
         End While
 
         solveRPN(tokenList.ToArray(), variables)
